@@ -1,0 +1,3 @@
+Namespace DataAware
+
+End Namespace
