@@ -60,7 +60,7 @@ Namespace DataAware
             ' VALUES, so the two stay in the same order.
             Dim cols As New List(Of DataProperty)(mValueCols)
             For Each k As Object In mKeyCols
-                cols.Add(k)
+                If k.IsInsertable Then cols.Add(k)
             Next
             Dim first As Boolean = True
             For Each col As DataProperty In cols
