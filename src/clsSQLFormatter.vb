@@ -176,7 +176,7 @@ Public Class clsSQLFormatter
             Case "access"
                 Return "#" & Format(odate, "dd-MMM-yyyy") & " 00:00:00#"
             Case Else
-                Return Format(odate, "yyyy-MM-dd") & "00:00:00"
+                Return Format(odate, "yyyy-MM-dd") & " 00:00:00"
         End Select
     End Function
     Public Function dateMaxShort(ByVal odate As Date) As String
@@ -186,7 +186,7 @@ Public Class clsSQLFormatter
             Case "access"
                 Return "#" & Format(odate, "dd-MMM-yyyy") & " 23:59:59#"
             Case Else
-                Return Format(odate, "yyyy-MM-dd") & "00:00:00"
+                Return Format(odate, "yyyy-MM-dd") & " 23:59:59"
         End Select
     End Function
     ''' <summary>
