@@ -190,12 +190,12 @@ Public Class clsSQLFormatter
         End Select
     End Function
     ''' <summary>
-    ''' Dispatches on the exact runtime type name, and Nothing gives "". Any unlisted type,
+    ''' Dispatches on the exact runtime type name, and Nothing gives NULL. Any unlisted type,
     ''' including Int64 and Boolean, returns Nothing.
     ''' </summary>
     Public Function objFormat(ByVal charz) As Object
         If charz Is Nothing Then
-            Return ""
+            Return "NULL"
         End If
 
         Dim sDataType As String = charz.GetType.ToString
@@ -238,16 +238,16 @@ Public Class clsSQLFormatter
         End Select
     End Function
     ''' <summary>
-    ''' Text conversion uses the current culture's decimal separator.
+    ''' Written with a point as the decimal separator, whatever the current culture.
     ''' </summary>
     Private Function decimal_format(ByVal n As Decimal) As String
         Select Case LCase(mSystem_Database)
             Case "mysql"
-                Return n
+                Return n.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Case "access"
-                Return n
+                Return n.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Case Else
-                Return n
+                Return n.ToString(System.Globalization.CultureInfo.InvariantCulture)
         End Select
     End Function
     ''' <summary>

@@ -12,11 +12,12 @@ Public Class DataCustomTypeProperty
     End Sub
 
     ''' <summary>
-    ''' A Nothing value throws here, and so does a SubProperty found on no type.
+    ''' A Nothing value gives Nothing, and a SubProperty found on no type throws.
     ''' </summary>
     Public Overrides Function GetValue(ByVal o As Object) As Object
         Dim value As Object
         value = MyBase.GetValue(o)
+        If value Is Nothing Then Return Nothing
         Dim t As Type = value.GetType
         Dim pinfo As PropertyInfo
         ' Case-insensitive lookup that includes non-public members, walking base types and

@@ -67,7 +67,7 @@ Namespace DataAware
                 If Not first Then
                     sb.Append(", ")
                 End If
-                sb.Append(col.ColumnName)
+                sb.Append(mSqlFormatter.BracketsItem(col.ColumnName))
                 first = False
             Next
             sb.AppendLine(")")

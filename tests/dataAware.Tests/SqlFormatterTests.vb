@@ -21,17 +21,21 @@ Public Class SqlFormatterTests
         Assert.Equal("42", CStr(access.objFormat(42)))
         Assert.Equal("'42'", CStr(mysql.objFormat(42)))
         Assert.Equal("'42'", CStr(other.objFormat(42)))
-        Assert.Equal("2.5", CStr(mysql.objFormat(2.5)))
-        Assert.Equal("19.95", CStr(access.objFormat(19.95D)))
         Assert.Equal("#05-Nov-2023 9:5:7#", CStr(access.objFormat(d)))
         Assert.Equal("'2023-11-05 9:5:7'", CStr(mysql.objFormat(d)))
         Assert.Equal("2023-11-05 9:5:7", CStr(other.objFormat(d)))
-        Assert.Equal("", CStr(mysql.objFormat(Nothing)))
+        Assert.Equal("NULL", CStr(mysql.objFormat(Nothing)))
         Assert.Equal("'a\\b''c'", mysql.PadQ("a\b'c"))
         Assert.Equal("'a\b''''c'", access.PadQ("a\b''c"))
         Assert.Equal("[order]", access.BracketsItem("order"))
         Assert.Equal("`order`", other.BracketsItem("order"))
         Assert.Equal("[]``", access.OpenBrackets() & access.CloseBrackets() & mysql.OpenBrackets() & mysql.CloseBrackets())
+        ' Numbers keep the point under a culture whose decimal separator is a comma.
+        Dim comma As CultureInfo = CType(CultureInfo.InvariantCulture.Clone(), CultureInfo)
+        comma.NumberFormat.NumberDecimalSeparator = ","
+        CultureInfo.CurrentCulture = comma
+        Assert.Equal("2.5", CStr(mysql.objFormat(2.5)))
+        Assert.Equal("19.95", CStr(access.objFormat(19.95D)))
     End Sub
 
     <Fact>

@@ -31,7 +31,7 @@ Public Class SqlGeneratorTests
     <Fact>
     Public Sub InsertListsValueColumnsThenInsertableKeys()
         Dim o As New Order
-        Assert.Equal("INSERT INTO Orders" & NL & " (Customer, Placed, Qty, City, Shop)" & NL &
+        Assert.Equal("INSERT INTO Orders" & NL & " ([Customer], [Placed], [Qty], [City], [Shop])" & NL &
                      "VALUES('Ann', #05-Nov-2023 9:5:7#, 3, 'Leeds', 'Kate''s')" & NL,
                      New SqlGenerator(o).AsInsertSQL(o))
     End Sub
@@ -63,7 +63,7 @@ Public Class SqlGeneratorTests
         Dim gen As New SqlGenerator(New Order)
         Dim other As New Order With {.No = 7, .Place = Nothing}
         Assert.Contains("[OrderNo] = 7", gen.AsDeleteSQL(other))
-        ' A custom-type column whose value is Nothing throws.
-        Assert.Throws(Of NullReferenceException)(Function() gen.AsInsertSQL(other))
+        ' A custom-type column whose value is Nothing is written as NULL.
+        Assert.EndsWith("VALUES('Ann', #05-Nov-2023 9:5:7#, 3, NULL, 'Kate''s')" & NL, gen.AsInsertSQL(other))
     End Sub
 End Class
