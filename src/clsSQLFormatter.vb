@@ -198,7 +198,6 @@ Public Class clsSQLFormatter
             Return "NULL"
         End If
 
-        Dim sDataType As String = charz.GetType.ToString
         Select Case LCase(charz.GetType.ToString)
             Case "system.string"
                 Return string_format(charz)
@@ -273,12 +272,10 @@ Public Class clsSQLFormatter
         Try
 
             Dim iQuotePosition As Integer
-            Dim iLimit As Integer
             Dim sStringCopy As String
             Dim sStringReturn As String
 
             sStringCopy = sStringPassed
-            iLimit = Len(sStringCopy)
             sStringCopy = Trim(sStringCopy)
 
             If LCase(mSystem_Database) <> "access" Then

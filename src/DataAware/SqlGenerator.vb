@@ -138,16 +138,14 @@ Namespace DataAware
         End Function
 
         Private Function AsValueSetter(ByVal col As String, ByVal val As Object)
-            Dim nwln As String = System.Environment.NewLine
             With mSqlFormatter
-                Return " " & .BracketsItem(col) & " = " & .objFormat(val) & "," & nwln
+                Return " " & .BracketsItem(col) & " = " & .objFormat(val) & "," & NL
             End With
         End Function
 
         Private Function AsWhereClause(ByVal col As String, ByVal val As Object)
-            Dim nwln As String = System.Environment.NewLine
             With mSqlFormatter
-                Return " " & .BracketsItem(col) & " = " & .objFormat(val) & " AND " & nwln
+                Return " " & .BracketsItem(col) & " = " & .objFormat(val) & " AND " & NL
             End With
 
         End Function
