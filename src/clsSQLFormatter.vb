@@ -210,7 +210,7 @@ Public Class clsSQLFormatter
             Case "system.int32"
                 Return integer_format(charz)
             Case "system.datetime"
-                Return data_format(charz)
+                Return date_format(charz)
             Case "system.long"
 
         End Select
@@ -252,7 +252,7 @@ Public Class clsSQLFormatter
     ''' <summary>
     ''' Same layout as todayDate, with no zero-padding of the time parts.
     ''' </summary>
-    Private Function data_format(ByVal oDate As Date) As String
+    Private Function date_format(ByVal oDate As Date) As String
         Select Case LCase(mSystem_Database)
             Case "mysql"
                 Return "'" & Format(oDate, "yyyy-MM-dd") & " " & oDate.Hour & ":" & oDate.Minute & ":" & oDate.Second & "'"
