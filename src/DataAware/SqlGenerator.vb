@@ -59,7 +59,7 @@ Namespace DataAware
             ' Value columns come first, then keys; the same list drives both the column names and
             ' VALUES, so the two stay in the same order.
             Dim cols As New List(Of DataProperty)(mValueCols)
-            For Each k As Object In mKeyCols
+            For Each k As DataKeyProperty In mKeyCols
                 If k.IsInsertable Then cols.Add(k)
             Next
             Dim first As Boolean = True
